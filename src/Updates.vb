@@ -41,7 +41,7 @@ Public Class Updates
             If System.IO.File.Exists(MainDir & "Prodkey.txt") Then
                 Try
                     Dim MyReader As Microsoft.VisualBasic.FileIO.TextFieldParser =
-                       My.Computer.FileSystem.OpenTextFieldParser(MainDir & "prodkey.txt")
+                       My.Computer.FileSystem.OpenTextFieldParser(MainDir & "Prodkey.txt")
                     MyReader.TextFieldType = FileIO.FieldType.Delimited
                     MyReader.Delimiters = New String() {vbTab}
                     Dim currentRow As String()

@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports DBSupportV8
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' Runs the program from its start on data folders that the tests make.
@@ -84,14 +81,16 @@ Public Module Harness
                             messages.Add(openForm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(openForm))
                             openForm.Close()
                         ElseIf window IsNot Nothing AndAlso window.UPDone.CanSelect AndAlso Not acting Then
-                            ' shown, and no message box holds it
+                            ' shown, and no message box holds it; act runs outside the tick, so that the ticks close its message boxes
                             acting = True
-                            Try
-                                If act IsNot Nothing Then act(window)
-                            Catch ex As Exception
-                                failure = ex
-                            End Try
-                            window.UPDone.PerformClick()
+                            window.BeginInvoke(Sub()
+                                                   Try
+                                                       If act IsNot Nothing Then act(window)
+                                                   Catch ex As Exception
+                                                       failure = ex
+                                                   End Try
+                                                   window.UPDone.PerformClick()
+                                               End Sub)
                         End If
                     Next
                 End Sub
