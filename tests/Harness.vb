@@ -5,6 +5,7 @@ Public Module Harness
     Public ReadOnly ThisYear As Long = Year(Date.Today)
     Public ReadOnly ThisMonth As Long = Month(Date.Today)
     Public ReadOnly ThisQuarter As Integer = (Month(Date.Today) + 2) \ 3
+    Private Const SubURL As String = "https:\\www.fenmenodevelopment.com\ARSUB\"
 
     ' A data folder whose subscription database holds the records, from record 3 on.
     Public Function DataFolder(ParamArray records() As SubscriptionDB.SubscriptionDBRecord) As String
@@ -46,8 +47,8 @@ Public Module Harness
         rec.SubThisYear = subYear
         rec.SubStartQuarter = 1
         rec.SubEndQUarter = endQuarter
-        rec.SubURL = "https:\\www.fenmenodevelopment.com\ARSUB\"
-        rec.SubURLThisYear = "CQY" & YearCoded(subYear, "{0}{1}{2}{3}") & "USAR\"
+        rec.SubURL = SubURL
+        rec.SubURLThisYear = SubURLThisYear(subYear)
         rec.SubRecActive = True
         Return rec
     End Function
@@ -58,8 +59,12 @@ Public Module Harness
         Return String.Format(pattern, Val(digits(1)) + 4, Val(digits(2)) + 3, digits(3), digits(0), quarterLetter)
     End Function
 
+    Private Function SubURLThisYear(subYear As Long) As String
+        Return "CQY" & YearCoded(subYear, "{0}{1}{2}{3}") & "USAR\"
+    End Function
+
     Public Function DownloadAddress(fileName As String) As String
-        Return "https:\\www.fenmenodevelopment.com\ARSUB\CQY" & YearCoded(ThisYear, "{0}{1}{2}{3}") & "USAR\" & fileName
+        Return SubURL & SubURLThisYear(ThisYear) & fileName
     End Function
 
     Public Function CallPrivate(target As Object, name As String, ParamArray args() As Object) As Object
