@@ -6,6 +6,7 @@ Module Program
         DisplayWin.DisplayWin.MainDir = If(args.Length > 0, IO.Path.GetFullPath(args(0) & "/"), AppDomain.CurrentDomain.BaseDirectory)
         UpdateManager = New Updates
         UpdateManager.ShowDialog()
+        UpdateManager.Dispose()
     End Sub
 
     ' Shows the download's address in the window's browser panel, as UBPurchase_Click shows the purchase page.

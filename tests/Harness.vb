@@ -5,7 +5,7 @@ Public Module Harness
     Public ReadOnly ThisYear As Long = Year(Date.Today)
     Public ReadOnly ThisMonth As Long = Month(Date.Today)
     Public ReadOnly ThisQuarter As Integer = (Month(Date.Today) + 2) \ 3
-    Private Const SubURL As String = "https:\\www.fenmenodevelopment.com\ARSUB\"
+    Private Const SubURL As String = "https:\\downloads.test\sub\"
 
     ' A data folder whose subscription database holds the records, from record 3 on.
     Public Function DataFolder(ParamArray records() As SubscriptionDB.SubscriptionDBRecord) As String

@@ -16,7 +16,7 @@ Public Class UpdateManagerTests
                                                   shown.UPDone.PerformClick()
                                               End Sub)
         Assert.StartsWith(NoSubscription, Assert.Single(messages))
-        Assert.False(window.Visible)
+        Assert.True(window.IsDisposed)
     End Sub
 
     <Theory>
