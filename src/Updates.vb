@@ -97,6 +97,8 @@ Public Class Updates
     End Sub
     Private Sub UpdateNowProcess(ByVal whichOne As Integer)
         On Error GoTo Whoops
+        subDB.DBFileGet(CurrentSubRecordNum) ' SubRec may hold a refused activation code's components
+        SubRec = subDB.SubscriptionDBRec
 
         Dim intYear As Long = Year(Date.Today)
         Dim intMonth As Long = Month(Date.Today)

@@ -73,9 +73,11 @@ Public Class UpdateManagerTests
         Dim messages = RunStart(folder, Sub(window)
                                             window.txtActivateCode.Text = code
                                             window.UBActivate.PerformClick()
+                                            Assert.Equal(before, DBBytes(folder))
+                                            window.UPNow0.PerformClick() ' the update saves the subscription as it stands
                                         End Sub)
         Assert.StartsWith("Invalid activation code", Assert.Single(messages))
-        Assert.Equal(before, DBBytes(folder))
+        Assert.Equal(Subscription(ThisYear, 4, 0).SubComponent, FirstRecord(folder).SubComponent)
         Assert.Equal("pv-umnrz-zz-000000-0745678AutoUser", IO.File.ReadAllText(folder & "/Prodkey.txt"))
     End Sub
 
