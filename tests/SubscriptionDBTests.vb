@@ -13,7 +13,6 @@ Public Class SubscriptionDBTests
         db.DBFilePut(4, changed)
         db.DBFileGet(3)
         Dim first = db.SubscriptionDBRec
-        db.DBFileGet(4)
         Assert.True(first.SubComponent(0))
         Assert.False(first.SubComponent(1))
         db.DeleteRec(3)
